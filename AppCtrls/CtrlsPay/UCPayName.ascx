@@ -1,0 +1,1 @@
+<%@ Control Language="C#" AutoEventWireup="false" CodeBehind="UCPayName.ascx.vb" Inherits="AppCtrls.UCPayName" %>
