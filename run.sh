@@ -69,6 +69,7 @@ case "$1" in
   start) start || { stop; exit 1; } ;;
   stop) stop ;;
   test)
+    stop; rm -rf "$RUN/pg"   # the tests start from the seed data
     build && start || { stop; exit 1; }
     dotnet test tests/; rc=$?
     stop; exit $rc ;;

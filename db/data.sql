@@ -47,3 +47,25 @@ insert into attGroupItem values ('A1', 1, '發票', 'ProdPay'), ('A1', 2, '驗�
 insert into actPayAttItem values (115, 1, 0, 115, 1, 'A1', 1, '1'), (115, 1, 0, 115, 1, 'A1', 3, '1');
 insert into bgtBudget values (115, 'D01', 1, 'P01', '01', '1', 500000), (115, 'D01', 1, 'P01', '02', '1', 300000),
  (115, 'D01', 1, 'P02', '03', '1', 100000), (115, 'D03', 1, 'P31', '31', '1', 200000);
+-- Acts set aside for the approval, transfer and budget-surplus jobs.
+insert into actMain (acmYear, acmNo, acmWordNum, acmKidNum, acmMarkDate, acmMoney, acmMemo, acmBgtDepNo, acmWorkDepNo, acmBizNo,
+  acmEmpNo, acmWorkUserNo, acmTeaCode, acmUnitPassFlag, acmCateGrpFlag, acmFinalFlag) values
+ (115, 10, '1150010', 'P1', '2026-12-10', 60000, '網路設備採購', 'D01', 'D01', 'B1', 'U01', '王小明', 'T1', '1', '1', '0'),
+ (115, 11, '1150011', 'P1', '2026-12-11', 40000, '會議場地', 'D01', 'D01', 'B1', 'U01', '王小明', 'T1', '1', '0', '0'),
+ (115, 12, '1150012', 'P1', '2026-12-12', 30000, '講師鐘點費', 'D01', 'D01', 'B1', 'U01', '王小明', 'T1', '1', '0', '0'),
+ (115, 13, '1150013', 'P1', '2026-12-13', 25000, '書報費', 'D01', 'D01', 'B1', 'U01', '王小明', 'T1', '1', '0', '0');
+insert into actPay (acmYear, acmNo, acmNo1, acpPayYear, acpPayNo, acpMarkDate, acpMoney, acpMemo, acpPayKind, acpBgtDepNo,
+  acpUserNo, acpUserName, acpDepNo, acpPassFlag, acpUnitPassFlag, acpUnitPassDate, acpUnitPassUser, acpReadyFlag) values
+ (115, 10, 0, 115, 1, '2026-12-14', 20000, '網路設備第一期', '0', 'D01', 'U01', '王小明', 'D01', '0', '1', '2026-12-14', '陳主任', '0'),
+ (115, 11, 0, 115, 1, '2026-12-14', 40000, '場地租金', '0', 'D01', 'U01', '王小明', 'D01', '0', '1', '2026-12-14', '陳主任', '0'),
+ (115, 12, 0, 115, 1, '2026-12-14', 30000, '講師費', '0', 'D01', 'U01', '王小明', 'D01', '0', '0', null, null, '0'),
+ (115, 13, 0, 115, 1, '2026-12-14', 25000, '書報費', '0', 'D01', 'U01', '王小明', 'D01', '0', '0', null, null, '0');
+insert into actVisa (acmYear, acmNo, acvNo, acmNo1, acpPayYear, acpPayNo, acvBgtDepNo, acvAccKind, acvBgtSource, codCodeVer,
+  acvPlanCode, acvOutlayCode, acvMoney, acvMemo, acvBgtSourCnt, acvPrePayFlag, acvPassFlag) values
+ (115, 10, 1, 0, 115, 1, 'D01', '2', '1', 1, 'P01', '02', 20000, '交換器', 0, '0', '0'),
+ (115, 11, 1, 0, 115, 1, 'D01', '1', '1', 1, 'P01', '01', 30000, '場地', 0, '0', '0'),
+ (115, 11, 2, 0, 115, 1, 'D01', '1', '1', 1, 'P02', '03', 10000, '布置', 0, '0', '0'),
+ (115, 12, 1, 0, 115, 1, 'D01', '1', '1', 1, 'P01', '01', 30000, '鐘點費', 0, '0', '0'),
+ (115, 13, 1, 0, 115, 1, 'D01', '1', '1', 1, 'P02', '03', 25000, '書報', 0, '0', '0');
+insert into actPayProd (acmYear, acmNo, acmNo1, acpPayYear, acpPayNo, appFac, appMoney, appQty, appQuotFlag)
+ values (115, 10, 0, 115, 1, '網通公司', 40000, 2, '0');

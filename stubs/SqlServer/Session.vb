@@ -1,5 +1,5 @@
 ' Stand-in for SQL Server for this project: one client connection. Reads TDS 7.4 requests (PRELOGIN, LOGIN7, SQLBatch,
-' RPC sp_executesql, TransactionManager, Attention), runs each statement on its own PostgreSQL connection and answers
+' RPC sp_executesql, TransactionManager, Attention), runs the statements on a PostgreSQL connection of its own and answers
 ' with TDS tokens (COLMETADATA, ROW, DONE, ERROR, ENVCHANGE, LOGINACK, RETURNSTATUS, DONEPROC).
 Class Session
     ' Collation Chinese_Taiwan_Stroke_CI_AS (LCID 0x0404, code page 950) for character data
@@ -311,12 +311,13 @@ Class Session
     Private Function WriteResult(r As NpgsqlDataReader) As Integer
         Dim nf = r.FieldCount, objRows As New List(Of Object())
         Dim tc(nf - 1) As TypeCode, intScale(nf - 1) As Integer, blnLong(nf - 1) As Boolean
-        For i = 0 To nf - 1 : tc(i) = Type.GetTypeCode(r.GetFieldType(i)) : Next
+        For i = 0 To nf - 1 : tc(i) = If(r.GetFieldType(i) Is GetType(DateOnly), TypeCode.DateTime, Type.GetTypeCode(r.GetFieldType(i))) : Next
         While r.Read()
             Dim v(nf - 1) As Object
             r.GetValues(v)
             For i = 0 To nf - 1
                 If v(i) Is DBNull.Value Then Continue For
+                If TypeOf v(i) Is DateOnly Then v(i) = CType(v(i), DateOnly).ToDateTime(TimeOnly.MinValue)
                 Select Case tc(i)
                     Case TypeCode.Int16, TypeCode.Int32, TypeCode.Int64, TypeCode.Double, TypeCode.Single, TypeCode.Boolean, TypeCode.DateTime
                     Case TypeCode.Decimal : intScale(i) = Math.Max(intScale(i), CDec(v(i)).Scale)
