@@ -28,7 +28,8 @@ function fnCallPayDtlDialog(args) {
 </head>
 <body>
 <form id="form1" runat="server">
-<table id="TablePass" runat="server"><tr><td><asp:Label ID="LBPassDate" runat="server" Text="審核日期" /></td><td><asp:TextBox ID="TBAcpPassDate" runat="server" Columns="10" /></td></tr></table>
+<table id="TablePass" runat="server"><tr><td><asp:Label ID="LBPassDate" runat="server" Text="審核日期" /></td><td><asp:TextBox ID="TBAcpPassDate" runat="server" Columns="10" /></td>
+<td>審核金額</td><td><asp:TextBox ID="TBAcpPassMoney" runat="server" Columns="10" /></td><td>審核說明</td><td><asp:TextBox ID="TBAcpPassMemo" runat="server" Columns="30" /></td></tr></table>
 <div id="divdatamsg" runat="server" style="color:red"><asp:Label ID="LBDataMsg" runat="server" /></div>
 <asp:CheckBox ID="CBAcpUnitPassFlag" runat="server" Text="單位審核" />
 <asp:CheckBox ID="CBSecrearyFlag" runat="server" Text="秘書室核章" />

@@ -8,6 +8,8 @@ Public Class Site
     ' ACT_WEB_PORT / ACT_SQL_PORT point the tests at a second copy of the site on this machine.
     Public Shared ReadOnly Root As String = "http://127.0.0.1:" & If(Environment.GetEnvironmentVariable("ACT_WEB_PORT"), "8080")
     Public Shared ReadOnly ConnStr As String = "Data Source=127.0.0.1," & If(Environment.GetEnvironmentVariable("ACT_SQL_PORT"), "14330") & ";Initial Catalog=ActDB;User ID=test;Password=test;Encrypt=False"
+    ' The site's folder (its web.config): ACT_WEB_ROOT, else the repository the test assembly was built in.
+    Public Shared ReadOnly WebRoot As String = If(Environment.GetEnvironmentVariable("ACT_WEB_ROOT"), IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../..")))
     Private ReadOnly objCookies As New CookieContainer
     Public Html As String
     Public Url As String

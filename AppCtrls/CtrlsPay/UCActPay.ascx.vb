@@ -154,6 +154,8 @@ Partial Public Class UCActPay
 
     ' Inserts the new payment (next number of the act) or updates the shown one, inside the page's transaction.
     Public Sub SaveData(Optional ByVal p1 As Object = Nothing, Optional ByVal objTrans As SqlTransaction = Nothing)
+        ' The page's CheckAllInputData checks only its own (read-only) date box, so the open mark date box is refused here with its message.
+        If Trim(MarkText()) <> "" AndAlso ToolsFun.WebDateFun.StrToDate(MarkText()) Is Nothing Then Throw New Exception("請示日期日期格式錯誤。")
         RaiseEvent GetAllDataBeforeSave()
         RaiseEvent GetAllVisaMoney_Even()
         Dim bolAdd As Boolean = SetWorkStatus = "add"
