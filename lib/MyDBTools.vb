@@ -1,6 +1,4 @@
 ' The suite's parameterized database helpers.
-Imports System.Configuration
-
 Namespace MyDBTools
 
     Public Class DBSQLTool
@@ -43,7 +41,7 @@ End Namespace
 Namespace MyDBTools.DBTools
     Public Class DBConfig
         Public Shared Function ConnectionString() As String
-            Return ConfigurationManager.ConnectionStrings("ActDB").ConnectionString
+            Return Configuration.ConfigurationManager.ConnectionStrings("ActDB").ConnectionString
         End Function
     End Class
 End Namespace

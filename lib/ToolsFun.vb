@@ -1,6 +1,4 @@
 ' The suite's web helpers: messages, drop-down lists, database access and dates.
-Imports System.Configuration
-
 Namespace ToolsFun
 
     Public Class WebMsgFun

@@ -1,6 +1,5 @@
 ' Adding, editing, cancelling and deleting a payment on FrmActPay in mode 1 (menu M01); acts 6 and 8 only,
 ' left as the seed has them (no payments) by Clean.
-Imports System.Text.RegularExpressions
 
 Public Class Payments
     Private Shared ReadOnly aryTables() As String = {"actPay", "actVisa", "actPayDtlProd", "actPayProd", "actPayAttItem", "actPayStage", "actPayAttPaidFrom"}

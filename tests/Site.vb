@@ -1,7 +1,4 @@
 ' The one test helper: a browser session on the running site (./run.sh start), and the database behind it.
-Imports System.Net
-Imports System.Text.RegularExpressions
-
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 Public Class Site
