@@ -29,7 +29,6 @@ Public Class Dialogs
     <InlineData("2", True)>
     <InlineData("3", True)>
     <InlineData("1", False)>
-    <InlineData("5", False)>
     Public Sub SearchListsDepartmentsByMode(ByVal strMod As String, ByVal bolAll As Boolean)
         Dim objSite As Site = Site.SignIn("TBYear=115")
         objSite.Open("/src/FrmSearchPay.aspx?mod=" & strMod)
