@@ -16,8 +16,7 @@ Namespace DB
         ' ROC or western date text (or a Date) in; the Date, or DBNull when it is empty or no date.
         Friend Shared Function DateVal(ByVal objDate As Object) As Object
             If TypeOf objDate Is Date Then Return objDate
-            Dim objRet As Object = ToolsFun.WebDateFun.StrToDate(objDate & ""), dtmDate As Date
-            If objRet Is Nothing AndAlso Date.TryParse(objDate & "", dtmDate) Then objRet = dtmDate
+            Dim objRet As Object = ToolsFun.WebDateFun.StrToDate(objDate & "")
             If objRet Is Nothing Then Return DBNull.Value
             Return objRet
         End Function

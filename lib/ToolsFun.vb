@@ -63,15 +63,17 @@ Namespace ToolsFun
     End Class
 
     Public Class WebDateFun
-        ' ROC ("115/12/01") or western ("2026/12/01") date text in; the date, or Nothing when the text is no date.
+        ' ROC ("115/12/01") or western ("2026/12/01", or as the server's culture writes a date) text in;
+        ' the date, or Nothing when the text is no date.
         Public Shared Function StrToDate(ByVal strDate As String) As Object
             Dim aryPart() As String = Trim(strDate & "").Split(" "c)(0).Replace("-", "/").Split("/"c)
-            If aryPart.Length <> 3 Then Return Nothing
-            Dim intY, intM, intD As Integer
-            If Not Integer.TryParse(aryPart(0), intY) OrElse Not Integer.TryParse(aryPart(1), intM) OrElse Not Integer.TryParse(aryPart(2), intD) Then Return Nothing
-            If intY < 1000 Then intY += 1911
-            If intM < 1 OrElse intM > 12 OrElse intD < 1 OrElse intD > Date.DaysInMonth(intY, intM) Then Return Nothing
-            Return New Date(intY, intM, intD)
+            Dim intY, intM, intD As Integer, dtmDate As Date
+            If aryPart.Length = 3 AndAlso Integer.TryParse(aryPart(0), intY) AndAlso Integer.TryParse(aryPart(1), intM) AndAlso Integer.TryParse(aryPart(2), intD) Then
+                If intY < 1000 Then intY += 1911
+                If intM >= 1 AndAlso intM <= 12 AndAlso intD >= 1 AndAlso intD <= Date.DaysInMonth(intY, intM) Then Return New Date(intY, intM, intD)
+            End If
+            If Date.TryParse(strDate & "", dtmDate) Then Return dtmDate.Date
+            Return Nothing
         End Function
     End Class
 
