@@ -3,8 +3,9 @@ Namespace DB.BaseSql.DAT
     Public Class BaseAct
         Private Const strActCols As String = "acmYear,acmNo,acmWordNum,acmWordNumSubNo,acmTopWordNum,acmSourWordNum,acmKidNum,acmActKind,acmMarkDate,acmMoney,acmMemo,acmBgtDepNo,acmWorkDepNo,acmBizNo,acmEmpNo,acmWorkUserNo,acmTeaCode,acmUnitPassFlag,acmProdVisaKind,acmProdKind,acmEtcPayment,acmProdLevelKind,acmAutoPrePayFlag,acmCateGrpFlag,acmFinalFlag,acmFinalDate,acmProdFac,acmProdFac1,acmProdFac2,acmProdFac3,acmProdMoney,acmProdMoney1,acmProdMoney2,acmProdMoney3"
 
-        ' One row per act/sub-act of the year; parWhereTxt and parOrderTxt are the caller's SQL, used as given.
-        Public Shared Function GetAllActMainDT(ByVal parAcmYear As Integer, ByVal parKidNum As String, Optional ByVal p3 As Object = Nothing, Optional ByVal parAcmNo As Integer = -1, Optional ByVal parAcmWordNum As String = Nothing, Optional ByVal p6 As Object = Nothing,
+        ' One row per act/sub-act of the year; parFindTxt holds the search dialog's fields (see FindWhere), parWhereTxt is the
+        ' caller's SQL, used as given, and parOrderTxt a column of the list with ASC or DESC (else the newest act comes first).
+        Public Shared Function GetAllActMainDT(ByVal parAcmYear As Integer, ByVal parKidNum As String, Optional ByVal parFindTxt As String = Nothing, Optional ByVal parAcmNo As Integer = -1, Optional ByVal parAcmWordNum As String = Nothing, Optional ByVal p6 As Object = Nothing,
                 Optional ByVal parSMonth As Object = Nothing, Optional ByVal parEMonth As Object = Nothing, Optional ByVal p9 As Object = Nothing, Optional ByVal parWorkDepNo As String = Nothing, Optional ByVal parBgtDepNo As String = Nothing,
                 Optional ByVal p12 As Object = Nothing, Optional ByVal p13 As Object = Nothing, Optional ByVal p14 As Object = Nothing, Optional ByVal parAcmNo1 As Integer = -1, Optional ByVal parField As String = Nothing,
                 Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing, Optional ByVal p19 As Object = Nothing, Optional ByVal p20 As Object = Nothing, Optional ByVal p21 As Object = Nothing,
@@ -26,11 +27,54 @@ Namespace DB.BaseSql.DAT
             If parWorkDepNo & "" <> "" Then strSql &= " And M.acmWorkDepNo=@parWorkDepNo"
             If parBgtDepNo & "" <> "" Then strSql &= " And M.acmBgtDepNo=@parBgtDepNo"
             If parAcmNo1 >= 0 Then strSql &= " And IsNull(M1.acmNo1,0)=@parAcmNo1"
-            strSql &= " " & parWhereTxt & ") X Order By " & IIf(parOrderTxt & "" = "", "acmNo Desc, acmNo1 Desc", parOrderTxt)
-            Return SqlFun.GetTable(strSql, Nothing, Nothing, Nothing, SqlFun.Par("@parAcmYear", parAcmYear, SqlDbType.SmallInt), SqlFun.Par("@parKidNum", parKidNum & "", SqlDbType.NVarChar),
+            Dim colFind As New List(Of SqlParameter)
+            Dim bolOrder As Boolean = Text.RegularExpressions.Regex.IsMatch(parOrderTxt & "", "^(" & strActCols.Replace(",", "|") & "|acmNo1|acm1Money|acm1Memo|acmBgtDepName|acpPaidMoney) (ASC|DESC)$", Text.RegularExpressions.RegexOptions.IgnoreCase)
+            strSql &= FindWhere(parAcmYear, parFindTxt, colFind) & " " & parWhereTxt & ") X Order By " & IIf(bolOrder, parOrderTxt, "acmNo Desc, acmNo1 Desc")
+            Return SqlFun.GetTable(strSql, Nothing, Nothing, Nothing, New SqlParameter() {SqlFun.Par("@parAcmYear", parAcmYear, SqlDbType.SmallInt), SqlFun.Par("@parKidNum", parKidNum & "", SqlDbType.NVarChar),
                 SqlFun.Par("@parAcmNo", parAcmNo, SqlDbType.Int), SqlFun.Par("@parAcmWordNum", parAcmWordNum & "", SqlDbType.NVarChar),
                 SqlFun.Par("@parSDate", New Date(parAcmYear + 1911, intSMonth, 1), SqlDbType.DateTime), SqlFun.Par("@parEDate", New Date(parAcmYear + 1911, intEMonth, 1).AddMonths(1), SqlDbType.DateTime),
-                SqlFun.Par("@parWorkDepNo", parWorkDepNo & "", SqlDbType.NVarChar), SqlFun.Par("@parBgtDepNo", parBgtDepNo & "", SqlDbType.NVarChar), SqlFun.Par("@parAcmNo1", parAcmNo1, SqlDbType.SmallInt))
+                SqlFun.Par("@parWorkDepNo", parWorkDepNo & "", SqlDbType.NVarChar), SqlFun.Par("@parBgtDepNo", parBgtDepNo & "", SqlDbType.NVarChar), SqlFun.Par("@parAcmNo1", parAcmNo1, SqlDbType.SmallInt)}.Concat(colFind).ToArray())
+        End Function
+
+        ' The search dialog's filled fields, handed on by FrmSearchPay.aspx as name=value&..., as conditions over the act M,
+        ' its sub-act M1 and the act's visa lines V; each value goes into colFind as a parameter.
+        Private Shared Function FindWhere(ByVal parAcmYear As Integer, ByVal parFindTxt As String, ByVal colFind As List(Of SqlParameter)) As String
+            Dim colVal As Specialized.NameValueCollection = HttpUtility.ParseQueryString(parFindTxt & "")
+            Dim strAct As String = "", strVisa As String = ""
+            For Each strKey As String In colVal.AllKeys
+                Dim strVal As String = colVal(strKey) & "", aryPart() As String = strVal.Split(":"c)
+                If strVal = "" Then Continue For
+                Select Case strKey
+                    Case "DDLBgtDep" : strAct &= " And M.acmBgtDepNo=" & FindPar(colFind, strKey, strVal, SqlDbType.NVarChar)
+                    Case "DDLWorkDep" : strAct &= " And M.acmWorkDepNo=" & FindPar(colFind, strKey, strVal, SqlDbType.NVarChar)
+                    Case "DDLWorkUnit" : strAct &= " And M.acmBizNo=" & FindPar(colFind, strKey, strVal, SqlDbType.NVarChar)
+                    Case "DDLMonth"
+                        Dim dtmMonth As New Date(parAcmYear + 1911, CInt(Val(strVal)), 1)
+                        strAct &= " And M.acmMarkDate>=" & FindPar(colFind, "SDate", dtmMonth, SqlDbType.DateTime) & " And M.acmMarkDate<" & FindPar(colFind, "EDate", dtmMonth.AddMonths(1), SqlDbType.DateTime)
+                    Case "TBStaff" : strAct &= " And M.acmWorkUserNo Like " & FindPar(colFind, strKey, "%" & strVal & "%", SqlDbType.NVarChar)
+                    Case "TBMemo" : strAct &= " And M.acmMemo Like " & FindPar(colFind, strKey, "%" & strVal & "%", SqlDbType.NVarChar)
+                    Case "TBMoney" : strAct &= " And M.acmMoney=" & FindPar(colFind, strKey, Val(strVal), SqlDbType.Decimal)
+                    Case "TBAcmWordNum" : strAct &= " And M.acmWordNum Like " & FindPar(colFind, strKey, "%" & strVal & "%", SqlDbType.NVarChar)
+                    Case "DDLFinalKind" : strAct &= " And IsNull(M.acmFinalFlag,'0')=" & FindPar(colFind, strKey, strVal, SqlDbType.NVarChar)
+                    Case "DDLLevelKind" : strAct &= " And IsNull(M.acmProdLevelKind,'0')=" & FindPar(colFind, strKey, strVal, SqlDbType.NVarChar)
+                    Case "DDLPayKind" : strAct &= " And Exists (Select * From actPay P Where P.acmYear=M.acmYear And P.acmNo=M.acmNo And P.acmNo1=IsNull(M1.acmNo1,0) And P.acpPayKind=" & FindPar(colFind, strKey, strVal, SqlDbType.NVarChar) & ")"
+                    Case "DDLAccKind" : strVisa &= " And V.acvAccKind=" & FindPar(colFind, strKey, strVal, SqlDbType.NVarChar)
+                    Case "DDLBgtSource" : strVisa &= " And V.acvBgtSource=" & FindPar(colFind, strKey, strVal, SqlDbType.NVarChar)
+                    Case "DDLPlan", "DDLOul"    ' version:plan code, version:outlay code
+                        strVisa &= " And V.codCodeVer=" & FindPar(colFind, strKey & "Ver", CInt(Val(aryPart(0))), SqlDbType.SmallInt) &
+                            " And V." & IIf(strKey = "DDLPlan", "acvPlanCode", "acvOutlayCode") & "=" & FindPar(colFind, strKey, aryPart(UBound(aryPart)), SqlDbType.NVarChar)
+                    Case "TBAcvMemo" : strVisa &= " And V.acvMemo Like " & FindPar(colFind, strKey, "%" & strVal & "%", SqlDbType.NVarChar)
+                    Case "TBacvMoney" : strVisa &= " And V.acvMoney=" & FindPar(colFind, strKey, Val(strVal), SqlDbType.Decimal)
+                End Select
+            Next
+            If strVisa <> "" Then strAct &= " And Exists (Select * From actVisa V Where V.acmYear=M.acmYear And V.acmNo=M.acmNo And V.acmNo1=IsNull(M1.acmNo1,0)" & strVisa & ")"
+            Return strAct
+        End Function
+
+        ' Adds objValue to colFind as parameter @find<strName> and gives back that name.
+        Private Shared Function FindPar(ByVal colFind As List(Of SqlParameter), ByVal strName As String, ByVal objValue As Object, ByVal objType As SqlDbType) As String
+            colFind.Add(SqlFun.Par("@find" & strName, objValue, objType))
+            Return "@find" & strName
         End Function
 
         ' On its own connection: the payment is ready ("1") when accounting-passed and no stage row of it is pending.

@@ -1,24 +1,24 @@
 ' Plan codes and the login check.
 Namespace DB.LSBAct.DAT
     Public Class BaseCodeDT
-        ' Plans of the year valid at parDate; of one department, or of all when parDepNo is "".
+        ' Plans of the year valid at parDate, valued version, parSep and plan code; of one department, or of all when parDepNo is "".
         Public Shared Function GetDepPlanDT(ByVal p1 As Object, ByVal parYear As Integer, ByVal parDepNo As String, ByVal p4 As Object, ByVal parDate As Object, ByVal p6 As Object, ByVal parSep As String, ByVal p8 As Boolean, ByVal p9 As Integer, ByVal p10 As Object, ByVal p11 As Object, ByVal p12 As Boolean, ByVal p13 As Boolean) As DataTable
             Dim objDate As Object = SqlFun.DateVal(parDate)
             If IsDBNull(objDate) Then objDate = Date.Today
-            Dim strSql As String = "Select Distinct codPlanCode, codPlanName From codDepPlan Where codYear=@parYear And codBeginDate<=@parDate And (codEndDate Is Null Or codEndDate>=@parDate)"
+            Dim strSql As String = "Select Distinct LTRIM(STR(codCodeVer))+@parSep+codPlanCode As Code, codPlanName From codDepPlan Where codYear=@parYear And codBeginDate<=@parDate And (codEndDate Is Null Or codEndDate>=@parDate)"
             If parDepNo & "" <> "" Then strSql &= " And depNo=@parDepNo"
-            Return SqlFun.GetTable(strSql & " Order By codPlanCode", Nothing, Nothing, Nothing, SqlFun.Par("@parYear", parYear, SqlDbType.SmallInt),
+            Return SqlFun.GetTable(strSql & " Order By 1", Nothing, Nothing, Nothing, SqlFun.Par("@parYear", parYear, SqlDbType.SmallInt), SqlFun.Par("@parSep", parSep & "", SqlDbType.NVarChar),
                 SqlFun.Par("@parDate", objDate, SqlDbType.DateTime), SqlFun.Par("@parDepNo", parDepNo & "", SqlDbType.NVarChar))
         End Function
 
-        ' The caller's column list over codDepPlanOutlay A, by department, version (non-zero) and outlay code when given.
-        Public Shared Function GetDepPlanOutlayDT(ByVal parFields As String, ByVal parVer As Integer, ByVal parDepNo As String, ByVal parOutlayCode As String, ByVal p5 As Object, ByVal parDate As Object, ByVal p7 As Object, ByVal parSep As String, ByVal p9 As Boolean, ByVal p10 As Object, ByVal p11 As Object, ByVal p12 As Object) As DataTable
+        ' The caller's column list over codDepPlanOutlay A, by department, version (non-zero) and plan code when given.
+        Public Shared Function GetDepPlanOutlayDT(ByVal parFields As String, ByVal parVer As Integer, ByVal parDepNo As String, ByVal parPlanCode As String, ByVal p5 As Object, ByVal parDate As Object, ByVal p7 As Object, ByVal parSep As String, ByVal p9 As Boolean, ByVal p10 As Object, ByVal p11 As Object, ByVal p12 As Object) As DataTable
             Dim strSql As String = "Select " & parFields & " From codDepPlanOutlay A Where 1=1"
             If parDepNo & "" <> "" Then strSql &= " And A.depNo=@parDepNo"
             If parVer <> 0 Then strSql &= " And A.codCodeVer=@parVer"
-            If parOutlayCode & "" <> "" Then strSql &= " And A.oulOutlayCode=@parOutlayCode"
+            If parPlanCode & "" <> "" Then strSql &= " And A.codPlanCode=@parPlanCode"
             Return SqlFun.GetTable(strSql & " Order By 1", Nothing, Nothing, Nothing, SqlFun.Par("@parDepNo", parDepNo & "", SqlDbType.NVarChar),
-                SqlFun.Par("@parVer", parVer, SqlDbType.SmallInt), SqlFun.Par("@parOutlayCode", parOutlayCode & "", SqlDbType.NVarChar))
+                SqlFun.Par("@parVer", parVer, SqlDbType.SmallInt), SqlFun.Par("@parPlanCode", parPlanCode & "", SqlDbType.NVarChar))
         End Function
     End Class
 

@@ -219,7 +219,7 @@ Partial Public Class FrmActPay
             Response.End()
         End If
 
-        strDefKidNum = Request.QueryString("acmkidnum") & ""
+        If Request.QueryString("acmkidnum") & "" <> "" Then strDefKidNum = Request.QueryString("acmkidnum") & ""
         strAcmWordNum = Request.QueryString("acmwordnum") & ""
         intDefAcmNo1 = Val(Request.QueryString("acmno1") & "")
         intDefAcpPayNo = Val(Request.QueryString("acppayno") & "")
@@ -660,10 +660,10 @@ Partial Public Class FrmActPay
             Me.BtnEdit.Enabled = False
             Me.BtnDelete.Enabled = False
         Else
-            Me.BtnAdd.Enabled = True
-            Me.BtnEdit.Enabled = True
-            Me.BtnDelete.Enabled = True
             If strModFlag & "" = "2" Then
+                Me.BtnAdd.Enabled = True
+                Me.BtnEdit.Enabled = True
+                Me.BtnDelete.Enabled = True
                 Me.CBAccPassFlag.Enabled = True
             ElseIf strModFlag & "" = "5" Then
                 Me.CBAccPassFlag.Enabled = False
@@ -695,9 +695,9 @@ Partial Public Class FrmActPay
     Private Sub MoveToCurrentData(Optional ByVal parAcmNo As Integer = -1, Optional ByVal parAcmWordNum As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing, Optional ByVal parAcmNo1 As Integer = Nothing)
         Dim objTable As New System.Data.DataTable, intRecNo As Integer = -1
         If strLoadSortDepFlag = 0 Then
-            objTable = LoadGrid1Data(, , , , InformationSecurityDefense.Defense_XSS.XSSHtmlEncode(Me.DDLSortDep.SelectedValue), , , InformationSecurityDefense.Defense_XSS.XSSHtmlEncode(Me.TBFindSql.Value))
+            objTable = LoadGrid1Data(, , , , InformationSecurityDefense.Defense_XSS.XSSHtmlEncode(Me.DDLSortDep.SelectedValue))
         Else
-            objTable = LoadGrid1Data(, , , , , InformationSecurityDefense.Defense_XSS.XSSHtmlEncode(Me.DDLSortDep.SelectedValue), , InformationSecurityDefense.Defense_XSS.XSSHtmlEncode(Me.TBFindSql.Value))
+            objTable = LoadGrid1Data(, , , , , InformationSecurityDefense.Defense_XSS.XSSHtmlEncode(Me.DDLSortDep.SelectedValue))
         End If
 
         With objTable
@@ -894,6 +894,7 @@ Partial Public Class FrmActPay
     End Sub
 
     Private Sub TxtClear(Optional ByVal parReSetFlag As Boolean = False)
+        Me.ClearMasterData()
         Dim objCtrl As TextBox
         objCtrl = CType(Me.FindControl("TBWordSubNum"), TextBox)
         If objCtrl IsNot Nothing Then objCtrl.Text = ""
@@ -1118,9 +1119,9 @@ Partial Public Class FrmActPay
     Private Sub BindGrid1Data(Optional ByVal parAcmNo As Integer = -1, Optional ByVal parAcmWordNum As String = Nothing, Optional ByVal parSMonth As Integer = Nothing, Optional ByVal parEMonth As Integer = Nothing, Optional ByVal parWorkUnitNo As String = Nothing, Optional ByVal parBgtUnitNo As String = Nothing, Optional ByVal parField As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing)
         Dim objTable As System.Data.DataTable
         If strLoadSortDepFlag = 0 Then
-            objTable = LoadGrid1Data(parAcmNo, parAcmWordNum, parSMonth, IIf(parEMonth <> Nothing, parEMonth, InformationSecurityDefense.Defense_XSS.XSSHtmlEncode(Me.DDLSortMonth.SelectedValue)), InformationSecurityDefense.Defense_XSS.XSSHtmlEncode(Me.DDLSortDep.SelectedValue),, parField, InformationSecurityDefense.Defense_XSS.XSSHtmlEncode(Me.TBFindSql.Value), InformationSecurityDefense.Defense_XSS.XSSHtmlEncode(Me.TBOrderTxt.Value))
+            objTable = LoadGrid1Data(parAcmNo, parAcmWordNum, parSMonth, IIf(parEMonth <> Nothing, parEMonth, InformationSecurityDefense.Defense_XSS.XSSHtmlEncode(Me.DDLSortMonth.SelectedValue)), InformationSecurityDefense.Defense_XSS.XSSHtmlEncode(Me.DDLSortDep.SelectedValue),, parField, , InformationSecurityDefense.Defense_XSS.XSSHtmlEncode(Me.TBOrderTxt.Value))
         Else
-            objTable = LoadGrid1Data(parAcmNo, parAcmWordNum, parSMonth, IIf(parEMonth <> Nothing, parEMonth, InformationSecurityDefense.Defense_XSS.XSSHtmlEncode(Me.DDLSortMonth.SelectedValue)),, InformationSecurityDefense.Defense_XSS.XSSHtmlEncode(Me.DDLSortDep.SelectedValue), parField, InformationSecurityDefense.Defense_XSS.XSSHtmlEncode(Me.TBFindSql.Value), InformationSecurityDefense.Defense_XSS.XSSHtmlEncodeV1(Me.TBOrderTxt.Value, 99))
+            objTable = LoadGrid1Data(parAcmNo, parAcmWordNum, parSMonth, IIf(parEMonth <> Nothing, parEMonth, InformationSecurityDefense.Defense_XSS.XSSHtmlEncode(Me.DDLSortMonth.SelectedValue)),, InformationSecurityDefense.Defense_XSS.XSSHtmlEncode(Me.DDLSortDep.SelectedValue), parField, , InformationSecurityDefense.Defense_XSS.XSSHtmlEncodeV1(Me.TBOrderTxt.Value, 99))
         End If
 
         Me.LBRecordCnt.Text = objTable.Rows.Count
@@ -1194,7 +1195,7 @@ Partial Public Class FrmActPay
             End If
         End If
 
-        objTable = DB.BaseSql.DAT.BaseAct.GetAllActMainDT(intDefYear, strDefKidNum, , parAcmNo, parAcmWordNum, "1", parSMonth, Me.DDLSortMonth.SelectedValue, , parWorkUnitNo, parBgtUnitNo, , , , , parField, parWhereTxt, parOrderTxt, 2, strDefBaseKidNum,, "1", "0")
+        objTable = DB.BaseSql.DAT.BaseAct.GetAllActMainDT(intDefYear, strDefKidNum, Me.TBFindSql.Value, parAcmNo, parAcmWordNum, "1", parSMonth, Me.DDLSortMonth.SelectedValue, , parWorkUnitNo, parBgtUnitNo, , , , , parField, parWhereTxt, parOrderTxt, 2, strDefBaseKidNum,, "1", "0")
         Return objTable
     End Function
 

@@ -6,33 +6,17 @@
 <title>付款資料查詢</title>
 <script type="text/javascript">
 function fnVal(id) { return document.getElementById(id).value.replace(/^\s+|\s+$/g, ''); }
-function fnQ(v) { return v.replace(/'/g, "''"); }
-function fnMonthDate(n) {   // first day of month n (1..13) of the act's year, as SQL both dialects take
-    return "Cast(Cast(M.acmYear+" + (n == 13 ? 1912 : 1911) + " As varchar(4))+'" + ('0' + (n == 13 ? 1 : n)).slice(-2) + "01' As date)";
-}
-// Builds " And ..." over alias M of the opener's act list from every filled field, hands it to the
-// opener's TBFindSql, posts back the opener's BtnSearch and closes.
+// Hands every filled field, as name=value&..., to the opener's TBFindSql (its act list turns them into
+// conditions over alias M, each value a parameter), posts back the opener's BtnSearch and closes.
 function fnOK() {
-    var s = '', w = '', v, a, n1 = fnVal('TBMoney').replace(/,/g, ''), n2 = fnVal('TBacvMoney').replace(/,/g, '');
+    var s = [], v, i, n1 = fnVal('TBMoney').replace(/,/g, ''), n2 = fnVal('TBacvMoney').replace(/,/g, '');
+    var ids = ['DDLBgtDep', 'DDLWorkDep', 'DDLWorkUnit', 'DDLMonth', 'TBStaff', 'TBMemo', 'TBAcmWordNum', 'DDLFinalKind', 'DDLLevelKind',
+               'DDLPayKind', 'DDLAccKind', 'DDLBgtSource', 'DDLPlan', 'DDLOul', 'TBAcvMemo'];
     if (isNaN(Number(n1)) || isNaN(Number(n2))) { alert('金額請輸入數字。'); return; }
-    if ((v = fnVal('DDLBgtDep'))) s += " And M.acmBgtDepNo='" + fnQ(v) + "'";
-    if ((v = fnVal('DDLWorkDep'))) s += " And M.acmWorkDepNo='" + fnQ(v) + "'";
-    if ((v = fnVal('DDLWorkUnit'))) s += " And M.acmBizNo='" + fnQ(v) + "'";
-    if ((v = fnVal('DDLMonth'))) s += " And M.acmMarkDate Between " + fnMonthDate(Number(v)) + " And " + fnMonthDate(Number(v) + 1) + " And Not (M.acmMarkDate=" + fnMonthDate(Number(v) + 1) + ")";
-    if ((v = fnVal('TBStaff'))) s += " And M.acmWorkUserNo Like N'%" + fnQ(v) + "%'";
-    if ((v = fnVal('TBMemo'))) s += " And M.acmMemo Like N'%" + fnQ(v) + "%'";
-    if (n1) s += " And M.acmMoney=" + Number(n1);
-    if ((v = fnVal('TBAcmWordNum'))) s += " And M.acmWordNum Like N'%" + fnQ(v) + "%'";
-    if ((v = fnVal('DDLFinalKind'))) s += " And IsNull(M.acmFinalFlag,'0')='" + fnQ(v) + "'";
-    if ((v = fnVal('DDLLevelKind'))) s += " And IsNull(M.acmProdLevelKind,'0')='" + fnQ(v) + "'";
-    if ((v = fnVal('DDLPayKind'))) s += " And Exists (Select * From actPay P Where P.acmYear=M.acmYear And P.acmNo=M.acmNo And P.acmNo1=IsNull(M1.acmNo1,0) And P.acpPayKind='" + fnQ(v) + "')";
-    if ((v = fnVal('DDLAccKind'))) w += " And V.acvAccKind='" + fnQ(v) + "'";
-    if ((v = fnVal('DDLBgtSource'))) w += " And V.acvBgtSource='" + fnQ(v) + "'";
-    if ((v = fnVal('DDLPlan'))) w += " And V.acvPlanCode='" + fnQ(v) + "'";
-    if ((v = fnVal('DDLOul'))) { a = v.split(':'); w += " And V.codCodeVer=" + Number(a[0]) + " And V.acvOutlayCode='" + fnQ(a[1] || '') + "'"; }
-    if ((v = fnVal('TBAcvMemo'))) w += " And V.acvMemo Like N'%" + fnQ(v) + "%'";
-    if (n2) w += " And V.acvMoney=" + Number(n2);
-    if (w) s += " And Exists (Select * From actVisa V Where V.acmYear=M.acmYear And V.acmNo=M.acmNo And V.acmNo1=IsNull(M1.acmNo1,0)" + w + ")";
+    for (i = 0; i < ids.length; i++) if ((v = fnVal(ids[i]))) s.push(ids[i] + '=' + encodeURIComponent(v));
+    if (n1) s.push('TBMoney=' + Number(n1));
+    if (n2) s.push('TBacvMoney=' + Number(n2));
+    s = s.join('&');
     if (window.opener && !window.opener.closed) {
         window.opener.document.getElementById('TBFindSql').value = s;
         window.opener.__doPostBack('BtnSearch', '');

@@ -109,8 +109,7 @@ Partial Public Class FrmSearchPay
     End Sub
 
     ''' <summary>
-    ''' Only DDLOul is refilled, filtered by the department and the previously chosen outlay rather
-    ''' than by DDLPlan's value.
+    ''' Only DDLOul is refilled, filtered by the department and DDLPlan's value (version:plan code).
     ''' </summary>
     Protected Sub DDLPlan_SelectedIndexChanged(sender As Object, e As EventArgs) Handles DDLPlan.SelectedIndexChanged
         Dim aryString() As String
@@ -122,7 +121,7 @@ Partial Public Class FrmSearchPay
         End If
 
         '--- 依照計劃代碼檔帶預算列別 ---
-        aryString = DDLOul.SelectedValue.Split(":"c)
+        aryString = DDLPlan.SelectedValue.Split(":"c)
         Dim intVer, tmpStr As String
         If UBound(aryString) = 1 Then
             intVer = Val(aryString(0))

@@ -31,6 +31,8 @@ Public Class Browse
         Assert.Equal("12", objSite.Value("DDLSortMonth"))
         Assert.Equal("D01", objSite.Value("DDLSortDep"))
         Assert.DoesNotContain("D02", Regex.Match(objSite.Html, "<select name=""DDLSortDep"".*?</select>", RegexOptions.Singleline).Value)
+        objSite.Open("/src/FrmActPay.aspx?MenuID=M01")   ' the menu's AcmKidNum stands when the address gives none
+        Assert.Equal("10", Count(objSite))
     End Sub
 
     <Fact>
@@ -95,9 +97,11 @@ Public Class Browse
     <Fact>
     Public Sub SearchDialogConditionFilters()
         Dim objSite As Site = Open("M01")
-        objSite.PostBack("BtnSearch", , "TBFindSql", " And M.acmMemo Like N'%文具%'")
+        objSite.PostBack("BtnSearch", , "TBFindSql", "TBMemo=" & Uri.EscapeDataString("文具"))
         Assert.Equal("2", Count(objSite))
         Assert.Equal({"1150003", "1150003"}, Rows(objSite))
+        objSite.PostBack("BtnSearch", , "TBFindSql", "DDLMonth=12&DDLOul=1%3A02")
+        Assert.Equal({"1150010", "1150001"}, Rows(objSite))
     End Sub
 
     <Theory>
@@ -129,6 +133,19 @@ Public Class Browse
     End Sub
 
     <Fact>
+    Public Sub FinalActWithPaymentRefusesAdd()
+        Site.Exec("Update actMain Set acmFinalFlag='1' Where acmYear=115 And acmNo=5")
+        Try
+            Dim objSite As Site = Open("M01")
+            objSite.PostBack("TBSearchSql", , "TBSearchSql", "1150005")
+            Assert.False(Enabled(objSite, "BtnAdd"))
+            Assert.True(Enabled(objSite, "BtnEdit"))
+        Finally
+            Site.Exec("Update actMain Set acmFinalFlag='0' Where acmYear=115 And acmNo=5")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub LockDateDisablesEditDeleteAboveLevel2()
         For Each strLevel As String In {"9", "2"}
             Dim objSite As Site = Open("M01", "TBLevel=" & strLevel, "TBLackDate=2026/12/05")
@@ -146,7 +163,7 @@ Public Class Browse
     <InlineData("M02", "1", "1150003", "1150001")>
     Public Sub PassStateFollowsMode(ByVal strMenu As String, ByVal strFlag As String, ByVal strShown As String, ByVal strHidden As String)
         Dim objSite As Site = Open(strMenu)
-        objSite.PostBack("BtnSearch", , "TBFindSql", " And M.acmNo In (1, 2, 3, 4, 5)")
+        objSite.PostBack("BtnSearch", , "TBFindSql", "TBAcmWordNum=115000")
         objSite.PostBack("DDLSortPassFlag", , "DDLSortPassFlag", strFlag)
         Assert.Contains(strShown, Rows(objSite))
         Assert.DoesNotContain(strHidden, Rows(objSite))

@@ -36,12 +36,14 @@ Public Class Dialogs
     End Sub
 
     <Fact>
-    Public Sub SearchDepartmentRefillsPlans()
+    Public Sub SearchDepartmentRefillsPlansAndPlanRefillsOutlays()
         Dim objSite As Site = Site.SignIn("TBYear=115")
         objSite.Open("/src/FrmSearchPay.aspx?mod=2")
         objSite.PostBack("DDLBgtDep", , "DDLBgtDep", "D03")
-        Assert.Equal({"", "P31"}, Options(objSite, "DDLPlan"))
+        Assert.Equal({"", "1:P31"}, Options(objSite, "DDLPlan"))
         objSite.PostBack("DDLBgtDep", , "DDLBgtDep", "D01")
-        Assert.Equal({"", "P01", "P02"}, Options(objSite, "DDLPlan"))
+        Assert.Equal({"", "1:P01", "1:P02"}, Options(objSite, "DDLPlan"))
+        objSite.Post("__EVENTTARGET=DDLPlan", "__EVENTARGUMENT=", "DDLOul=1:01", "DDLPlan=1:P02")   ' the plan, not the outlay chosen before
+        Assert.Equal({"", "1:03"}, Options(objSite, "DDLOul"))
     End Sub
 End Class
