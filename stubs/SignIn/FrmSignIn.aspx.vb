@@ -33,12 +33,8 @@ Namespace Stubs
             Session("LackDate") = TBLackDate.Text
 
             Dim strHtml As String = ""
-            For Each objRow As DataRow In MyDBTools.DBSQLTool.GetDBTable("Select PK_MnuNo, mnuName, mnuMode From sysMenu Order By PK_MnuNo", Nothing).Rows
-                Dim strKidNum As String = ""
-                For Each strPair As String In (objRow.Item("mnuMode") & "").Split("&"c)
-                    If LCase(strPair.Split("="c)(0)) = "acmkidnum" Then strKidNum = Mid(strPair, InStr(strPair, "=") + 1)
-                Next
-                strHtml &= "<li><a href=""../../src/FrmActPay.aspx?MenuID=" & Server.UrlEncode(objRow.Item("PK_MnuNo") & "") & "&amp;acmkidnum=" & Server.UrlEncode(strKidNum) & """>" & Server.HtmlEncode(objRow.Item("PK_MnuNo") & " " & objRow.Item("mnuName")) & "</a></li>"
+            For Each objRow As DataRow In MyDBTools.DBSQLTool.GetDBTable("Select PK_MnuNo, mnuName From sysMenu Order By PK_MnuNo", Nothing).Rows
+                strHtml &= "<li><a href=""../../src/FrmActPay.aspx?MenuID=" & Server.UrlEncode(objRow.Item("PK_MnuNo") & "") & """>" & Server.HtmlEncode(objRow.Item("PK_MnuNo") & " " & objRow.Item("mnuName")) & "</a></li>"
             Next
             LTMenu.Text = "<ul>" & strHtml & "</ul>"
         End Sub
