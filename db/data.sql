@@ -47,7 +47,7 @@ insert into attGroupItem values ('A1', 1, '發票', 'ProdPay'), ('A1', 2, '驗�
 insert into actPayAttItem values (115, 1, 0, 115, 1, 'A1', 1, '1'), (115, 1, 0, 115, 1, 'A1', 3, '1');
 insert into bgtBudget values (115, 'D01', 1, 'P01', '01', '1', 500000), (115, 'D01', 1, 'P01', '02', '1', 300000),
  (115, 'D01', 1, 'P02', '03', '1', 100000), (115, 'D03', 1, 'P31', '31', '1', 200000);
--- Acts set aside for the approval, transfer and budget-surplus jobs.
+-- Acts set aside for the approval, transfer and budget-surplus tests.
 insert into actMain (acmYear, acmNo, acmWordNum, acmKidNum, acmMarkDate, acmMoney, acmMemo, acmBgtDepNo, acmWorkDepNo, acmBizNo,
   acmEmpNo, acmWorkUserNo, acmTeaCode, acmUnitPassFlag, acmCateGrpFlag, acmFinalFlag) values
  (115, 10, '1150010', 'P1', '2026-12-10', 60000, '網路設備採購', 'D01', 'D01', 'B1', 'U01', '王小明', 'T1', '1', '1', '0'),

@@ -1,4 +1,4 @@
-' Issue 6: the unit pass (mode 5), the accounting pass (mode 2) and the secretary's quotation flag (mode 3) on acts 11-13.
+' The unit pass (mode 5), the accounting pass (mode 2) and the secretary's quotation flag (mode 3) on acts 11-13.
 Public Class Approvals
     Private Shared ReadOnly strToday As String = (Today.Year - 1911).ToString("000") & Today.ToString("/MM/dd")
 

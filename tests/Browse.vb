@@ -1,4 +1,4 @@
-' Issue 4: FrmActPay opens and browses (list, filters, sort, pages, select, find, search, menu, session, lock date).
+' FrmActPay opens and browses (list, filters, sort, pages, select, find, search, menu, session, lock date).
 Public Class Browse
     Private Shared Function Open(ByVal strMenu As String, ParamArray aryPairs() As String) As Site
         Dim objSite As Site = Site.SignIn({"TBYear=115", "TBMonth=12"}.Concat(aryPairs).ToArray())

@@ -1,4 +1,4 @@
-' Issue 2: the two dialog pages, FrmAcvBgtSourCntEdit (budget-source count of a visa line) and FrmSearchPay.
+' The two dialog pages, FrmAcvBgtSourCntEdit (budget-source count of a visa line) and FrmSearchPay.
 Public Class Dialogs
     Private Const strCntWhere As String = " Where acmYear=115 And acmNo=1 And acvNo=1"
 

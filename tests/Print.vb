@@ -1,4 +1,4 @@
-' Issue 9: Print opens the reports program with the chosen report and the act's keys.
+' Print opens the reports program with the chosen report and the act's keys.
 Public Class Print
     Private Shared Function OpenAct1() As Site
         Dim objSite As Site = Site.SignIn("TBYear=115", "TBMonth=12")

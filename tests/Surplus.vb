@@ -1,4 +1,4 @@
-' Issue 8: with AutoBidLeftToBudget = 1 the pass of a procurement act's first payment returns its surplus to the budget
+' With AutoBidLeftToBudget = 1 the pass of a procurement act's first payment returns its surplus to the budget
 ' (act 10: act 60,000 less contract 40,000 on the visa line's key D01/P01/02).
 Public Class Surplus
     Implements IClassFixture(Of Surplus.SettingOn)

@@ -1,4 +1,4 @@
-' Issue 7: with SentVisaDataToAccSys = 1 an accounting pass hands the payment's visa lines to the accounting system's intake (act 11).
+' With SentVisaDataToAccSys = 1 an accounting pass hands the payment's visa lines to the accounting system's intake (act 11).
 Public Class Transfer
     Implements IClassFixture(Of Transfer.SettingOn)
     Private Const strSent As String = "Select Count(*) From accVisaIntake Where acmYear=115 And acmNo=11 And acpPayNo=1 And aviExchNo<>''"
