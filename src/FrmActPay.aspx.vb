@@ -48,7 +48,7 @@ Partial Public Class FrmActPay
     Private strDefAcvPrePayFlag As String = ""
     Private strDefAcmActKind As String = ""
 
-    Private Sub FrmTravelApply_InitComplete(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.InitComplete
+    Private Sub FrmActPay_InitComplete(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.InitComplete
         objTmpCtrl1 = Me.LoadControl("..\AppCtrls\CtrlsPay\UCActPay.ascx")
         objTmpCtrl3 = Me.LoadControl("..\AppCtrls\CtrlsPay\UCPayVisa.ascx")
         objTmpCtrl8 = Me.LoadControl("..\AppCtrls\CtrlsProd\UCPayDtlProd.ascx")
@@ -296,7 +296,7 @@ Partial Public Class FrmActPay
         Me.CBAcpUnitPassFlag.ToolTip = parAcmUnitPassName & "｜" & parAcmUnitPassDate
     End Sub
 
-    Private Sub FrmTravelApply_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
+    Private Sub FrmActPay_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
         Dim objCtrl As Label
         Dim objItem As DataGridItem
         Dim intTmpAcmNo, intTmpAcmNo1 As Integer
@@ -359,7 +359,7 @@ Partial Public Class FrmActPay
         If Me.ViewState("strWorkStatus") <> "add" AndAlso Me.ViewState("strWorkStatus") <> "edit" Then Me.CheckBtnFun()
     End Sub
 
-    Private Sub FrmProdPay_PreRenderComplete(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRenderComplete
+    Private Sub FrmActPay_PreRenderComplete(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRenderComplete
         If Me.TBAcmWordNum.ToolTip <> "" Then Me.strPassFrameSrc = "../UI.Comm.Web/FrmPassData.aspx?acmYear=" & intDefYear & "&acmno=" & Val(TBAcmWordNum.ToolTip) & "&acpPayYear=" & intDefYear & "&acppayno=" & objCtrl1.GetAcpPayNo
 
         If ViewState("strWorkStatus") = "add" OrElse ViewState("strWorkStatus") = "edit" Then
@@ -1652,7 +1652,7 @@ Partial Public Class FrmActPay
         End Try
     End Sub
 
-    Protected Sub CBAcmUnitPassFlag_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CBAcpUnitPassFlag.CheckedChanged
+    Protected Sub CBAcpUnitPassFlag_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CBAcpUnitPassFlag.CheckedChanged
         If (Me.ViewState("strWorkStatus") <> "add" AndAlso Me.ViewState("strWorkStatus") <> "edit") Then
             If CBAcpUnitPassFlag.Enabled AndAlso Request.Form(postEventSourceID) = CBAcpUnitPassFlag.UniqueID Then
                 DepPassProcess()
