@@ -7,9 +7,9 @@ Partial Public Class FrmActPay
     Private intDefYear, intDefMonth As Integer
     Private BindFlag As Boolean = False
     Public strDefKidNum, strDefBaseKidNum, strModFlag As String
-    Private strAddAcmNo As Integer
-    Private strAddAcmNo1 As Integer
-    Private strAddAcmYear As Integer
+    Private intAddAcmNo As Integer
+    Private intAddAcmNo1 As Integer
+    Private intAddAcmYear As Integer
     Private strDefUserNo, strDefUserName As String
     Private strDefDepNo, strDefDepName, strDefRankNo As String
     Private strDefTeamNo, strDefTeamName As String
@@ -31,7 +31,7 @@ Partial Public Class FrmActPay
     Private strAutoUnitPass As String = "0"
     Private strLoadSortDepFlag As String = "0"
     Private strLoadAddMe As String = ""
-    Private bolAllowAdd As String = "1"
+    Private strAllowAdd As String = "1"
     Private strShowNotUnitPass As String = "0"
     Private strSentFlag As String = Val(Configuration.ConfigurationManager.AppSettings("SentVisaDataToAccSys") & "").ToString
     Private strLockDate As String
@@ -198,7 +198,7 @@ Partial Public Class FrmActPay
                     ElseIf LCase(Split(TmpAry(IntIdx), "=")(0)) = LCase("LoadSortDepFlag") Then
                         strLoadSortDepFlag = Split(TmpAry(IntIdx), "=")(1)
                     ElseIf LCase(Split(TmpAry(IntIdx), "=")(0)) = LCase("AllowAdd") Then
-                        bolAllowAdd = Split(TmpAry(IntIdx), "=")(1)
+                        strAllowAdd = Split(TmpAry(IntIdx), "=")(1)
                     ElseIf LCase(Split(TmpAry(IntIdx), "=")(0)) = LCase("ShowNotUnitPass") Then
                         strShowNotUnitPass = Split(TmpAry(IntIdx), "=")(1)
                     ElseIf LCase(Split(TmpAry(IntIdx), "=")(0)) = LCase("AtkCodeForTmpPay") Then
@@ -329,9 +329,9 @@ Partial Public Class FrmActPay
         ElseIf Me.ViewState("strWorkStatus") <> "add" AndAlso Me.ViewState("strWorkStatus") <> "edit" Then
             If DataGrid1.Items.Count > 0 Then
                 Me.CheckGrid1IndexValide()
-                If strAddAcmNo <> Nothing Then
-                    Me.MoveToCurrentData(strAddAcmNo, , , , strAddAcmNo1)
-                    strAddAcmNo = Nothing
+                If intAddAcmNo <> Nothing Then
+                    Me.MoveToCurrentData(intAddAcmNo, , , , intAddAcmNo1)
+                    intAddAcmNo = Nothing
                 Else
                     objItem = DataGrid1.Items(DataGrid1.SelectedIndex)
                     objCtrl = CType(objItem.FindControl("LBdgAcmNo"), Label)
@@ -381,7 +381,7 @@ Partial Public Class FrmActPay
             Me.BtnEdit.Enabled = False
             Me.BtnDelete.Enabled = False
         End If
-        If bolAllowAdd = "0" Then
+        If strAllowAdd = "0" Then
             Me.BtnAdd.Enabled = False
         End If
 
@@ -1052,16 +1052,16 @@ Partial Public Class FrmActPay
             If ViewState("strWorkStatus") = "edit" Then
                 If UpdateEditData() = "N" Then Exit Sub
                 strLoadAddMe = InformationSecurityDefense.Defense_XSS.XSSHtmlEncode(Me.TBAcmWordNum.Text)
-                strAddAcmNo1 = 0
+                intAddAcmNo1 = 0
                 Dim objCtrl As Label = CType(Me.DataGrid1.Items(Me.DataGrid1.SelectedIndex).FindControl("LBdgAcmNo1"), Label)
-                If objCtrl IsNot Nothing Then strAddAcmNo1 = Val(objCtrl.Text)
+                If objCtrl IsNot Nothing Then intAddAcmNo1 = Val(objCtrl.Text)
             ElseIf ViewState("strWorkStatus") = "add" Then
                 If UpdateAddData() = "N" Then Exit Sub
-                strAddAcmYear = intDefYear
-                strAddAcmNo = CInt(Me.TBAcmWordNum.ToolTip)
-                strAddAcmNo1 = 0
+                intAddAcmYear = intDefYear
+                intAddAcmNo = CInt(Me.TBAcmWordNum.ToolTip)
+                intAddAcmNo1 = 0
                 Dim objCtrl As Label = CType(Me.DataGrid1.Items(Me.DataGrid1.SelectedIndex).FindControl("LBdgAcmNo1"), Label)
-                If objCtrl IsNot Nothing Then strAddAcmNo1 = Val(objCtrl.Text)
+                If objCtrl IsNot Nothing Then intAddAcmNo1 = Val(objCtrl.Text)
                 Me.ClearGrid1Index()
                 strLoadAddMe = InformationSecurityDefense.Defense_XSS.XSSHtmlEncode(Me.TBAcmWordNum.Text)
             End If
@@ -1364,7 +1364,7 @@ Partial Public Class FrmActPay
         Cmd.Connection = ConnectionInformation
         Cmd.Transaction = objTrans
         With Cmd
-            Dim strTmpAcpPayNo As Integer, strTmpBgyUnitNo As String
+            Dim intTmpAcpPayNo1 As Integer, strTmpAcmCateGrpFlag As String
             Try
                 If strSentFlag = "1" Then DB.BaseSql.DAT.PayVisaToAccData.DeleteAccVisaData(intDefYear, Me.TBAcmWordNum.ToolTip, , , intDefYear, CStr(Me.objCtrl1.GetAcpPayNo), , Cmd, ConnectionInformation, objTrans)
                 DB.BaseSql.DAT.BasePayMDL.DeleteActPayData(intDefYear, Me.TBAcmWordNum.ToolTip, intDefYear, Me.objCtrl1.GetAcpPayNo, strLoginUserName, Cmd, objTrans, ConnectionInformation)
@@ -1383,11 +1383,11 @@ Partial Public Class FrmActPay
 
                 Dim strAutoBidLeftToBudget As String = Val(Configuration.ConfigurationSettings.AppSettings("AutoBidLeftToBudget") & "")
                 If strAutoBidLeftToBudget = "1" Then
-                    strTmpAcpPayNo = Val(ToolsFun.MsDbFun.GetDbVal(" Select Min(acpPayNo) From actPay Where acmYear=" & intDefYear & " And acmNo=" & Val(Me.TBAcmWordNum.ToolTip) & " And acpPayYear=" & intDefYear, , ConnectionInformation, objTrans) & "")
-                    If strTmpAcpPayNo = 0 Then
+                    intTmpAcpPayNo1 = Val(ToolsFun.MsDbFun.GetDbVal(" Select Min(acpPayNo) From actPay Where acmYear=" & intDefYear & " And acmNo=" & Val(Me.TBAcmWordNum.ToolTip) & " And acpPayYear=" & intDefYear, , ConnectionInformation, objTrans) & "")
+                    If intTmpAcpPayNo1 = 0 Then
                         objTmpCtrl = CType(Me.DataGrid1.Items(Me.DataGrid1.SelectedIndex).FindControl("LBdgAcmCateGrpFlag"), Label)
-                        If objTmpCtrl IsNot Nothing Then strTmpBgyUnitNo = Val(objTmpCtrl.Text)
-                        If strTmpBgyUnitNo = "1" Then
+                        If objTmpCtrl IsNot Nothing Then strTmpAcmCateGrpFlag = Val(objTmpCtrl.Text)
+                        If strTmpAcmCateGrpFlag = "1" Then
                             Dim sortColAutoBidBgtData As Collections.SortedList, sortColTmpAutoBidBgtData As Collections.SortedList = Nothing
                             sortColAutoBidBgtData = DB.ActFun.DAT.AutoBidAdjToBgt.GetOldAutoBidToBgtData(intDefYear, Me.TBAcmWordNum.ToolTip, intAcmNo1, 0, sortColTmpAutoBidBgtData, ConnectionInformation, Cmd, objTrans)
                             DB.ActFun.DAT.AutoBidAdjToBgt.DeletegbgtBudget(intDefYear, Me.TBAcmWordNum.ToolTip, intAcmNo1, 0, ConnectionInformation, Cmd, objTrans)
@@ -1619,12 +1619,12 @@ Partial Public Class FrmActPay
 
             strAutoBidLeftToBudget = Val(Configuration.ConfigurationSettings.AppSettings("AutoBidLeftToBudget") & "")
             If strAutoBidLeftToBudget = "1" Then
-                Dim intTmpAcpPayNo1 As Integer, strTmpBgyUnitNo As String
+                Dim intTmpAcpPayNo1 As Integer, strTmpAcmCateGrpFlag As String
                 objTmpLB = CType(Me.DataGrid1.Items(Me.DataGrid1.SelectedIndex).FindControl("LBdgAcmCateGrpFlag"), Label)
-                If objTmpLB IsNot Nothing Then strTmpBgyUnitNo = Val(objTmpLB.Text)
+                If objTmpLB IsNot Nothing Then strTmpAcmCateGrpFlag = Val(objTmpLB.Text)
                 intTmpAcpPayNo1 = Val(ToolsFun.MsDbFun.GetDbVal(" Select Min(acpPayNo) From actPay Where acmYear=" & intDefYear & " And acmNo=" & Val(Me.TBAcmWordNum.ToolTip) & " And acpPayYear=" & intDefYear, , parCn, parSqlTrans) & "")
                 If intTmpAcpPayNo1 > 0 AndAlso intTmpAcpPayNo1 = objCtrl1.GetAcpPayNo Then
-                    If strTmpBgyUnitNo = "1" Then
+                    If strTmpAcmCateGrpFlag = "1" Then
                         Dim sortColAutoBidBgtData As Collections.SortedList, sortColTmpAutoBidBgtData As Collections.SortedList = Nothing
                         sortColAutoBidBgtData = DB.ActFun.DAT.AutoBidAdjToBgt.GetOldAutoBidToBgtData(intDefYear, Val(Me.TBAcmWordNum.ToolTip), intTmpAcmNo1, 0, sortColTmpAutoBidBgtData, parCn, parSqlCm, parSqlTrans)
                         DB.ActFun.DAT.AutoBidAdjToBgt.DeletegbgtBudget(intDefYear, Val(Me.TBAcmWordNum.ToolTip), intTmpAcmNo1, 0, parCn, parSqlCm, parSqlTrans)
@@ -1701,16 +1701,16 @@ Partial Public Class FrmActPay
     End Sub
 
     Protected Sub TBSearchSql_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TBSearchSql.TextChanged
-        Dim strSearchNo As String, intSearchNO1 As Integer
+        Dim strSearchNo As String, intSearchNo1 As Integer
         If TBSearchSql.Text <> "" Then
             Dim StrAry() As String
             StrAry = TBSearchSql.Text.Split("-")
             strSearchNo = StrAry(0)
-            If UBound(StrAry) >= 1 Then intSearchNO1 = StrAry(1)
+            If UBound(StrAry) >= 1 Then intSearchNo1 = StrAry(1)
             Dim strTmpUnitNo As String = "", strWorkFlag As String = "", intSearchMonth As Integer = 0, intActLkFlow As Integer = 0, intAllowanceFlag As Integer = 0
 
             Dim strChkSearchRet As String
-            strChkSearchRet = DB.ActComFun.DAT.CoreFun.ChkSearchAcmWordNumP(intDefYear, strSearchNo, intSearchNO1, strModFlag, strDefDepNo, strDefKidNum, , "M", strLoadSortDepFlag, strShowNotUnitPass, strTmpUnitNo, intSearchMonth, strWorkFlag)
+            strChkSearchRet = DB.ActComFun.DAT.CoreFun.ChkSearchAcmWordNumP(intDefYear, strSearchNo, intSearchNo1, strModFlag, strDefDepNo, strDefKidNum, , "M", strLoadSortDepFlag, strShowNotUnitPass, strTmpUnitNo, intSearchMonth, strWorkFlag)
             If strChkSearchRet = "OK" Then
                 Me.TBFindSql.Value = ""
                 Me.DDLSortDep.SelectedIndex = ToolsFun.WebDDListFun.FindIdx(Me.DDLSortDep.Items, strTmpUnitNo & "")
