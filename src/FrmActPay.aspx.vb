@@ -54,10 +54,6 @@ Partial Public Class FrmActPay
         objTmpCtrl8 = Me.LoadControl("..\AppCtrls\CtrlsProd\UCPayDtlProd.ascx")
         objTmpCtrl9 = Me.LoadControl("..\AppCtrls\CtrlsProd\UCActPayProd.ascx")
         Try
-        Catch ex As Exception
-            objTmpCtrl2 = Nothing
-        End Try
-        Try
             objTmpCtrl4 = Me.LoadControl("..\AppCtrls\CtrlsPay\UCPayName.ascx")
         Catch ex As Exception
             objTmpCtrl4 = Nothing
@@ -156,8 +152,6 @@ Partial Public Class FrmActPay
         DB.LSBAct.DAT.BasicData.CheckSession(Me, Session("Default_UserName"), "1")
         intDefYear = Session("Default_Year")
         intDefMonth = Session("Default_Month")
-        intDefYear = CInt(Session("Default_Year"))
-        intDefMonth = CInt(Session("Default_Month"))
         strDefDepNo = Session("Default_UnitNo")
         strDefUserNo = Session("Default_UserNo")
         strDefUserName = Session("Default_UserName")
@@ -300,7 +294,6 @@ Partial Public Class FrmActPay
         Dim objCtrl As Label
         Dim objItem As DataGridItem
         Dim intTmpAcmNo, intTmpAcmNo1 As Integer
-        Dim intTmpPageNo, intTmpRecNo As Integer
         Dim strTmpAcmWordNum As String
 
         If BindFlag Then
@@ -476,7 +469,6 @@ Partial Public Class FrmActPay
 
     Private Sub SetAllCtrlVariable(Optional ByVal parStatus As String = Nothing, Optional ByVal parPageStatus As Integer = 1)
         Dim objCtrl As CheckBox
-        Dim objItem As DataGridItem
         Dim objTmpCtrl As Label
         Dim strAcmAllowanceFlag As String, intTmpAcmNo1 As Integer = 0
 
@@ -682,7 +674,7 @@ Partial Public Class FrmActPay
     End Sub
 
     Private Sub GetCurrentData(Optional ByVal parAcmNo As Integer = -1, Optional ByVal parAcmNo1 As Integer = Nothing, Optional ByVal parAcmWordNum As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing)
-        Dim objTable As New System.Data.DataTable
+        Dim objTable As System.Data.DataTable
         objTable = DB.BaseSql.DAT.BaseAct.GetAllActMainDT(intDefYear, strDefKidNum, , parAcmNo, parAcmWordNum, "1",,,,,,,,, parAcmNo1,, parWhereTxt, parOrderTxt, 2, , , "1", "1")
         With objTable
             If .Rows.Count > 0 Then
@@ -693,7 +685,7 @@ Partial Public Class FrmActPay
     End Sub
 
     Private Sub MoveToCurrentData(Optional ByVal parAcmNo As Integer = -1, Optional ByVal parAcmWordNum As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing, Optional ByVal parAcmNo1 As Integer = Nothing)
-        Dim objTable As New System.Data.DataTable, intRecNo As Integer = -1
+        Dim objTable As System.Data.DataTable, intRecNo As Integer = -1
         If strLoadSortDepFlag = 0 Then
             objTable = LoadGrid1Data(, , , , InformationSecurityDefense.Defense_XSS.XSSHtmlEncode(Me.DDLSortDep.SelectedValue))
         Else
@@ -1200,7 +1192,7 @@ Partial Public Class FrmActPay
     End Function
 
     Private Sub DataGrid1_ItemCreated(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs) Handles DataGrid1.ItemCreated
-        If e.Item.ItemType = ListItemType.Pager Then CType(e.Item.Controls(0), TableCell).Attributes.Add("colspan", CStr(10))
+        If e.Item.ItemType = ListItemType.Pager Then CType(e.Item.Controls(0), TableCell).Attributes.Add("colspan", "10")
     End Sub
 
     Protected Sub DataGrid1_ItemDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs) Handles DataGrid1.ItemDataBound
@@ -1330,7 +1322,6 @@ Partial Public Class FrmActPay
 
     Private Function CheckAllInputData()
         Dim strTmpMsg As String
-        Dim bolFlag As Boolean = False
         If Trim(TBAcmMarkDate.Text) <> "" Then
             If ToolsFun.WebDateFun.StrToDate(TBAcmMarkDate.Text) Is Nothing Then
                 If strTmpMsg <> "" Then strTmpMsg &= vbCrLf
@@ -1355,7 +1346,7 @@ Partial Public Class FrmActPay
     End Function
 
     Private Function UpdateDeleteData() As String
-        Dim ConnectionInformation As New SqlConnection
+        Dim ConnectionInformation As SqlConnection
         ConnectionInformation = ToolsFun.MsDbFun.NewConn()
         ConnectionInformation.Open()
         Dim Cmd As SqlCommand = ConnectionInformation.CreateCommand
@@ -1416,7 +1407,7 @@ Partial Public Class FrmActPay
     End Function
 
     Private Function UpdateEditData() As String
-        Dim ConnectionInformation As New SqlConnection
+        Dim ConnectionInformation As SqlConnection
         ConnectionInformation = ToolsFun.MsDbFun.NewConn()
         ConnectionInformation.Open()
         Dim Cmd As SqlCommand = ConnectionInformation.CreateCommand
@@ -1478,7 +1469,7 @@ Partial Public Class FrmActPay
     End Function
 
     Private Function UpdateAddData()
-        Dim ConnectionInformation As New SqlConnection
+        Dim ConnectionInformation As SqlConnection
         ConnectionInformation = ToolsFun.MsDbFun.NewConn()
         ConnectionInformation.Open()
         Dim Cmd As SqlCommand = ConnectionInformation.CreateCommand
@@ -1554,7 +1545,6 @@ Partial Public Class FrmActPay
         Dim intTmpAcmNo1 As Integer
         Dim objTmpLB As Label
         Dim strAutoBidLeftToBudget As String
-        Dim strTmpAcpPassFlag As String
         Dim bolTransOpen As Boolean
 
         strTmpMsg = DB.BaseSql.DAT.BaseFun.ChkStageData(intDefYear, Val(Me.TBAcmWordNum.ToolTip), 11)
@@ -1707,7 +1697,7 @@ Partial Public Class FrmActPay
             StrAry = TBSearchSql.Text.Split("-")
             strSearchNo = StrAry(0)
             If UBound(StrAry) >= 1 Then intSearchNo1 = StrAry(1)
-            Dim strTmpUnitNo As String = "", strWorkFlag As String = "", intSearchMonth As Integer = 0, intActLkFlow As Integer = 0, intAllowanceFlag As Integer = 0
+            Dim strTmpUnitNo As String = "", strWorkFlag As String = "", intSearchMonth As Integer = 0
 
             Dim strChkSearchRet As String
             strChkSearchRet = DB.ActComFun.DAT.CoreFun.ChkSearchAcmWordNumP(intDefYear, strSearchNo, intSearchNo1, strModFlag, strDefDepNo, strDefKidNum, , "M", strLoadSortDepFlag, strShowNotUnitPass, strTmpUnitNo, intSearchMonth, strWorkFlag)
@@ -1769,10 +1759,10 @@ Partial Public Class FrmActPay
             objCtrl9.strAcmProdFac2 = objCtrl8.GetAcmProdFac2
             objCtrl9.strAcmProdFac3 = objCtrl8.GetAcmProdFac3
             objCtrl9.strAcmProdFac = objCtrl8.GetAcmProdFac
-            objCtrl9.dblAcmProdMoney = Val(CStr(objCtrl8.GetAcmProdMoney) & "")
-            objCtrl9.dblAcmProdMoney1 = Val(CStr(objCtrl8.GetAcmProdMoney1) & "")
-            objCtrl9.dblAcmProdMoney2 = Val(CStr(objCtrl8.GetAcmProdMoney2) & "")
-            objCtrl9.dblAcmProdMoney3 = Val(CStr(objCtrl8.GetAcmProdMoney3) & "")
+            objCtrl9.dblAcmProdMoney = Val(objCtrl8.GetAcmProdMoney & "")
+            objCtrl9.dblAcmProdMoney1 = Val(objCtrl8.GetAcmProdMoney1 & "")
+            objCtrl9.dblAcmProdMoney2 = Val(objCtrl8.GetAcmProdMoney2 & "")
+            objCtrl9.dblAcmProdMoney3 = Val(objCtrl8.GetAcmProdMoney3 & "")
             objCtrl9.dblAcmProdQty = objCtrl8.GetMaxProdQty
         End If
     End Sub
