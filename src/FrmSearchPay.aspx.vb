@@ -78,17 +78,17 @@ Partial Public Class FrmSearchPay
             WebDDListFun.SetItems(DDLPlan, DB.LSBAct.DAT.BaseCodeDT.GetDepPlanDT(Nothing, intDefYear, DDLBgtDep.SelectedValue, Nothing, dtmDate, Nothing, ":", False, 2, Nothing, Nothing, False, False), "......", Nothing, False, True)
 
             ' This reads DDLOul before it is filled. A value that does not split into exactly two
-            ' parts, such as an empty one, leaves intVer and tmpStr as Nothing.
+            ' parts, such as an empty one, leaves intVer 0 and strPlanCode Nothing.
             aryString = DDLOul.SelectedValue.Split(":"c)
-            Dim intVer, tmpStr As String
+            Dim intVer As Integer, strPlanCode As String
             If UBound(aryString) = 1 Then
                 intVer = Val(aryString(0))
-                tmpStr = aryString(1)
+                strPlanCode = aryString(1)
             End If
 
             ' Item values take the form version:code, e.g. version 2 and code A01 give "2:A01".
             ' The Split above depends on this form.
-            WebDDListFun.SetItems(DDLOul, DB.LSBAct.DAT.BaseCodeDT.GetDepPlanOutlayDT(" DISTINCT  LTRIM(STR(A.codCodeVer))+':'+A.oulOutlayCode as Code, A.oulOutlayCode+ '   '+ A.oulOutlayName as Name ", intVer, DDLBgtDep.SelectedValue, tmpStr, Nothing, dtmDate, Nothing, ":", True, Nothing, Nothing, Nothing), "......", Nothing, False, False)
+            WebDDListFun.SetItems(DDLOul, DB.LSBAct.DAT.BaseCodeDT.GetDepPlanOutlayDT(" DISTINCT  LTRIM(STR(A.codCodeVer))+':'+A.oulOutlayCode as Code, A.oulOutlayCode+ '   '+ A.oulOutlayName as Name ", intVer, DDLBgtDep.SelectedValue, strPlanCode, Nothing, dtmDate, Nothing, ":", True, Nothing, Nothing, Nothing), "......", Nothing, False, False)
 
         End If
 
@@ -122,12 +122,12 @@ Partial Public Class FrmSearchPay
 
         '--- 依照計劃代碼檔帶預算列別 ---
         aryString = DDLPlan.SelectedValue.Split(":"c)
-        Dim intVer, tmpStr As String
+        Dim intVer As Integer, strPlanCode As String
         If UBound(aryString) = 1 Then
             intVer = Val(aryString(0))
-            tmpStr = aryString(1)
+            strPlanCode = aryString(1)
         End If
 
-        WebDDListFun.SetItems(DDLOul, DB.LSBAct.DAT.BaseCodeDT.GetDepPlanOutlayDT(" DISTINCT  LTRIM(STR(A.codCodeVer))+':'+A.oulOutlayCode as Code, A.oulOutlayCode+ '   '+ A.oulOutlayName as Name ", intVer, DDLBgtDep.SelectedValue, tmpStr, Nothing, dtmDate, Nothing, ":", True, Nothing, Nothing, Nothing), "......", Nothing, False, False)
+        WebDDListFun.SetItems(DDLOul, DB.LSBAct.DAT.BaseCodeDT.GetDepPlanOutlayDT(" DISTINCT  LTRIM(STR(A.codCodeVer))+':'+A.oulOutlayCode as Code, A.oulOutlayCode+ '   '+ A.oulOutlayName as Name ", intVer, DDLBgtDep.SelectedValue, strPlanCode, Nothing, dtmDate, Nothing, ":", True, Nothing, Nothing, Nothing), "......", Nothing, False, False)
     End Sub
 End Class
