@@ -83,8 +83,8 @@ Partial Public Class FrmAcvBgtSourCntEdit
     End Sub
 
     Private Sub CloseWindow(ByVal parMemoKeys As String)
-        Dim cstext1 As System.Web.UI.ClientScriptManager = DirectCast(HttpContext.Current.Handler, System.Web.UI.Page).ClientScript
-        Dim cstype As Type = DirectCast(HttpContext.Current.Handler, System.Web.UI.Page).GetType
+        Dim cstext1 As System.Web.UI.ClientScriptManager = Me.ClientScript
+        Dim cstype As Type = Me.GetType
         ' The fixed key "close" keeps the script from being registered twice in one request.
         If Not cstext1.IsStartupScriptRegistered(cstype, "close") Then
             cstext1.RegisterStartupScript(cstype, "close", " fnGetInfo('" & parMemoKeys & "');window.close();", True)     '資料回傳到原來的視窗
